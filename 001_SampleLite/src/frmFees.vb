@@ -108,14 +108,14 @@ Friend Class frmFees
 
 	''' <summary>
 	''' Compares the combo index straight with PaidWhenEnum values, so the item order in LoadCombo
-	''' must follow the enum. Periodic shows Periods. CustomInstallments also shows Spread and
+	''' must follow the enum. pawPeriodInstallment shows Periods. pawCustomInstallment also shows Spread and
 	''' renames Periods to Start Period. A blank or zero field is set to 1 (for example, 0 becomes
 	''' 1). Any other choice hides both fields.
 	''' </summary>
 	Private Sub SetPaidWhen()
 
 		Select Case cboPaidWhen.SelectedIndex
-			Case LoanEngineLiteNET.Loan.PaidWhenEnum.Periodic, LoanEngineLiteNET.Loan.PaidWhenEnum.CustomInstallments
+			Case LoanEngineLiteNET.Loan.PaidWhenEnum.pawPeriodInstallment, LoanEngineLiteNET.Loan.PaidWhenEnum.pawCustomInstallment
 				txtPeriods.Visible = True
 				lblPeriods.Visible = True
 				lblPeriods.Text = "Periods:"
@@ -124,7 +124,7 @@ Friend Class frmFees
 					txtPeriods.Text = "1"
 				End If
 
-				If cboPaidWhen.SelectedIndex = LoanEngineLiteNET.Loan.PaidWhenEnum.CustomInstallments Then
+				If cboPaidWhen.SelectedIndex = LoanEngineLiteNET.Loan.PaidWhenEnum.pawCustomInstallment Then
 					lblSpread.Visible = True
 					lblPeriods.Text = "Start Period:"
 					txtSpread.Visible = True
