@@ -255,6 +255,8 @@ Private Sub cmdCalc_Click_1(ByVal sender As System.Object, ByVal e As System.Eve
         ' the shared loan appear after the next Calculate or Refresh.
         frmInsurances.ShowDialog()
         frmInsurances.Close()
+        ' Mono leaves this window disabled when a modal screen ends by hiding itself, as this one does.
+        Me.Enabled = True
     End Sub
 
     Private Sub cmdFees_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFees.Click
@@ -263,5 +265,7 @@ Private Sub cmdCalc_Click_1(ByVal sender As System.Object, ByVal e As System.Eve
         ' closed once dismissed.
         frmFees.ShowDialog()
         frmFees.Close()
+        ' Mono leaves this window disabled when a modal screen ends by hiding itself, as this one does.
+        Me.Enabled = True
     End Sub
 End Class

@@ -155,11 +155,7 @@ Partial Class frmCustomInstallments
         Me.ClientSize = New System.Drawing.Size(375, 288)
         Me.Controls.Add(Me.fraInstallment)
         Me.Controls.Add(Me.lsvItems)
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
-        Me.MaximizeBox = False
-        Me.MinimizeBox = False
         Me.Name = "frmCustomInstallments"
-        Me.ShowInTaskbar = False
         Me.Text = "Custom Installments"
         Me.fraInstallment.ResumeLayout(False)
         Me.fraInstallment.PerformLayout()
