@@ -116,7 +116,7 @@ Public Class LoanTests
 		Assert.Equal(decExpected, objLoan.BuildTotalInstallments().Select(Function(objX) objX.Amount).ToArray())
 		Assert.Equal(114D, objLoan.FirstInstallment)
 		Assert.Equal(143D, objLoan.FinalInstallment)
-		Assert.Equal(1114D, objLoan.TotalChargeForCredit)
+		Assert.Equal(124D, objLoan.TotalChargeForCredit)
 		Assert.Equal(1200D + 12 + 24 + 36 + 7 + 15 + 30, objLoan.CalcTotalInstallments(Nothing))
 	End Sub
 

@@ -293,7 +293,8 @@ Public Class Loan
 		Dim colTotal As Installments = BuildTotalInstallments()
 
 		AmountOfCredit = CalcAmountOfCredit()
-		TotalChargeForCredit = InterestCharges + Fees.Sum(Function(objX) objX.Charge) + Insurances.Sum(Function(objX) objX.Premium)
+		' The interest, and each fee and insurance as often as the schedule charges it.
+		TotalChargeForCredit = InterestCharges + CalcTotalInstallments(colTotal) - CalcTotalInstallments(Installments)
 		BalancePayable = AmountOfCredit + TotalChargeForCredit
 		TotalAmountPayable = BalancePayable + Deposit
 		NormalInstallment = RegularInstallment()
