@@ -195,6 +195,33 @@ Public Class CalculatorTests
 		Assert.Equal("1008.49", mfrmCalc.txtFirstInstallment.Text)
 	End Sub
 
+	' With several rows selected, the edit goes to the focused row that filled the fields.
+	<Fact>
+	Public Sub FeesEditTheFocusedRowOfSeveralSelected()
+		Dim strFocused As String = ""
+		WhenShown(Of frmFees)(Sub(frmX)
+								  For Each strName As String In {"Alpha", "Beta"}
+									  frmX.cmdAdd.PerformClick()
+									  frmX.cboItem.Text = strName
+									  frmX.txtFee.Value = 100
+									  frmX.cmdTick(1).PerformClick()
+								  Next
+								  frmX.lsvItems.Items(0).Selected = True
+								  frmX.lsvItems.Items(1).Selected = True
+								  frmX.lsvItems.FocusedItem = frmX.lsvItems.Items(1)
+								  strFocused = frmX.lsvItems.Items(1).Text
+								  frmX.cmdEdit.PerformClick()
+								  frmX.txtFee.Value = 150
+								  frmX.cmdTick(1).PerformClick()
+								  frmX.cmdClose.PerformClick()
+							  End Sub)
+		mfrmCalc.cmdFees.PerformClick()
+
+		Assert.Equal({"Alpha", "Beta"}, mfrmCalc.TheLoan.Fees.Select(Function(objX) objX.Name).OrderBy(Function(strX) strX).ToArray())
+		Assert.Equal(150D, mfrmCalc.TheLoan.Fees.First(Function(objX) objX.Name = strFocused).Charge)
+		Assert.Equal(250D, mfrmCalc.TheLoan.Fees.Sum(Function(objX) objX.Charge))
+	End Sub
+
 	<Fact>
 	Public Sub InsurancesAreAddedReloadedAndDeletedThenCalculated()
 		Calculate("10000", "12", 12)
@@ -218,6 +245,32 @@ Public Class CalculatorTests
 		mfrmCalc.cmdCalc.PerformClick()
 		Assert.Equal("721.85", mfrmCalc.txtTotalChargeForCredit.Text)
 		Assert.Equal("948.49", mfrmCalc.txtFinalInstallment.Text)
+	End Sub
+
+	<Fact>
+	Public Sub InsurancesEditTheFocusedRowOfSeveralSelected()
+		Dim strFocused As String = ""
+		WhenShown(Of frmInsurances)(Sub(frmX)
+										For Each strName As String In {"Life", "Payment"}
+											frmX.cmdAdd.PerformClick()
+											frmX.cboItem.Text = strName
+											frmX.txtInsurance.Value = 60
+											frmX.cmdTick(1).PerformClick()
+										Next
+										frmX.lsvItems.Items(0).Selected = True
+										frmX.lsvItems.Items(1).Selected = True
+										frmX.lsvItems.FocusedItem = frmX.lsvItems.Items(1)
+										strFocused = frmX.lsvItems.Items(1).Text
+										frmX.cmdEdit.PerformClick()
+										frmX.txtInsurance.Value = 70
+										frmX.cmdTick(1).PerformClick()
+										frmX.cmdClose.PerformClick()
+									End Sub)
+		mfrmCalc.cmdInsurances.PerformClick()
+
+		Assert.Equal({"Life", "Payment"}, mfrmCalc.TheLoan.Insurances.Select(Function(objX) objX.Name).OrderBy(Function(strX) strX).ToArray())
+		Assert.Equal(70D, mfrmCalc.TheLoan.Insurances.First(Function(objX) objX.Name = strFocused).Premium)
+		Assert.Equal(130D, mfrmCalc.TheLoan.Insurances.Sum(Function(objX) objX.Premium))
 	End Sub
 
 	<Fact>

@@ -534,8 +534,8 @@ LocalError:
 	End Sub
 
 	''' <summary>
-	''' The target is the first selected row, not the focused one. Its key is copied onto a new Fee
-	''' that Amend uses to replace the stored entry. Only that row is redrawn; the list is not
+	''' The target is the focused row, whose fee PopulateEdit put in the fields. Its key is copied onto
+	''' a new Fee that Amend uses to replace the stored entry. Only that row is redrawn; the list is not
 	''' reloaded.
 	''' </summary>
 	Public Sub EditFee()
@@ -547,7 +547,7 @@ LocalError:
 		If lsvItems.FocusedItem Is Nothing Then
 			Exit Sub
 		End If
-		itmX = lsvItems.SelectedItems.Item(0)
+		itmX = lsvItems.FocusedItem
 
 		With tblX
 			If cboPaidWhen.SelectedIndex = -1 Then .PaidWhen = 0 Else .PaidWhen = CType(cboPaidWhen.SelectedIndex, LoanEngineLiteNET.Loan.PaidWhenEnum)

@@ -556,8 +556,8 @@ ErrHandler:
 
 	''' <summary>
 	''' Builds a replacement object from the fields, carrying the row's key as ItemKey, and hands it
-	''' to Amend with that key. The target is the first selected row. If a row is focused but none
-	''' is selected, SelectedItems(0) fails and the handler leaves everything unchanged.
+	''' to Amend with that key. The target is the focused row, whose insurance PopulateEdit put in the
+	''' fields.
 	''' </summary>
 	Public Sub EditInsurance()
 
@@ -569,7 +569,7 @@ ErrHandler:
 
 		If lsvItems.FocusedItem Is Nothing Then Exit Sub
 		objInsurance = New LoanEngineLiteNET.Insurance
-		itmX = lsvItems.SelectedItems.Item(0)
+		itmX = lsvItems.FocusedItem
 
 		With objInsurance
 			If cboPaidWhen.SelectedIndex = -1 Then
