@@ -209,8 +209,8 @@ Friend Class frmAmortization
 
 	''' <summary>
 	''' Builds a mask of "0." plus intDecPlace zeros and formats with it, so 1234.5 with 2 places
-	''' gives "1234.50". It then swaps "." for the first character of the symbol, which defaults to
-	''' "." when empty.
+	''' gives "1234.50". It then swaps the regional decimal separator for the first character of the
+	''' symbol, which defaults to "." when empty.
 	''' </summary>
 	Function FixDecimalPlace(ByRef dblValue As Double, ByRef intDecPlace As Short, Optional ByRef strDecimalSymbol As String = "") As String
 		Dim pstrDefault As String
@@ -228,7 +228,7 @@ Friend Class frmAmortization
 
 		Dim pstrValue As String
 		pstrValue = VB6.Format(dblValue, pstrDefault)
-		FixDecimalPlace = Replace(pstrValue, ".", strDecimalSymbol)
+		FixDecimalPlace = Replace(pstrValue, System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator, strDecimalSymbol)
 
 	End Function
 

@@ -183,6 +183,7 @@ Private Sub cmdCalc_Click_1(ByVal sender As System.Object, ByVal e As System.Eve
         txtBalloonPeriod.Text = ""
         txtBalloonPayment.Text = ""
         chkBalloonPayment.CheckState = System.Windows.Forms.CheckState.Unchecked
+        chkInterestOnly.CheckState = System.Windows.Forms.CheckState.Unchecked
         txtPeriods.Text = ""
         txtInterest.Text = ""
         txtCharges.Text = ""
