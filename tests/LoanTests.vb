@@ -82,7 +82,7 @@ Public Class LoanTests
 		Assert.Equal(754.43D, Money(objLoan.NormalInstallment))
 		Assert.Equal(objLoan.UpFrontTotal, 2 * Money(objLoan.NormalInstallment))
 		Assert.Equal("Up Front", objLoan.Installments(0).Name)
-		Assert.Equal(0, objLoan.FirstInstallmenetPeriod)
+		Assert.Equal(0, objLoan.FirstInstallmentPeriod)
 		Assert.Equal(1508.86D, objLoan.FirstInstallment)
 	End Sub
 
@@ -127,10 +127,10 @@ Public Class LoanTests
 		Calculate(objLoan)
 
 		Dim decBalance As Decimal = objLoan.CalcAmountOfCredit
-		Assert.Equal(0, objLoan.FirstInstallmenetPeriod)
+		Assert.Equal(0, objLoan.FirstInstallmentPeriod)
 		Assert.Equal(0D, objLoan.CalcInterestOnBalance(0))
 		Assert.Equal(90D, objLoan.CalcInterestOnBalance(1))
-		For intK As Integer = objLoan.FirstInstallmenetPeriod To objLoan.Periods
+		For intK As Integer = objLoan.FirstInstallmentPeriod To objLoan.Periods
 			decBalance = decBalance - objLoan.CalcPrincipalDue(intK)
 		Next
 		Assert.Equal(0D, Math.Round(decBalance, 6))

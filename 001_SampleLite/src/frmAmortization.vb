@@ -51,7 +51,7 @@ Friend Class frmAmortization
 	End Sub
 
 	''' <summary>
-	''' Builds one row per period from FirstInstallmenetPeriod through intCount inclusive; if the
+	''' Builds one row per period from FirstInstallmentPeriod through intCount inclusive; if the
 	''' first period is past intCount, the list stays empty.
 	''' </summary>
 	Sub LoadInstallments()
@@ -92,7 +92,7 @@ Friend Class frmAmortization
 			intCount = mobjLoan.Periods
 		End If
 
-		For intI = mobjLoan.FirstInstallmenetPeriod To intCount
+		For intI = mobjLoan.FirstInstallmentPeriod To intCount
 			' Lets the window process pending messages between rows so it stays responsive during
 			' a long fill.
 			System.Windows.Forms.Application.DoEvents()

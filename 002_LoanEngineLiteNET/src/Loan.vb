@@ -195,11 +195,11 @@ Public Class Loan
 		CalcBalloonAmount = RoundMoney(BalanceAfter(intPeriod) * (1 + PeriodRate()))
 	End Function
 
-	Public Function FirstInstallmenetPeriod() As Integer
+	Public Function FirstInstallmentPeriod() As Integer
 		If Installments.Count = 0 Then
-			FirstInstallmenetPeriod = 1
+			FirstInstallmentPeriod = 1
 		Else
-			FirstInstallmenetPeriod = Installments.Min(Function(objX) objX.Period)
+			FirstInstallmentPeriod = Installments.Min(Function(objX) objX.Period)
 		End If
 	End Function
 
