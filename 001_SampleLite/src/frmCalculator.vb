@@ -39,10 +39,10 @@ Friend Class frmCalculator
         TheLoan.Amount = Val(txtAmount.Text)
         TheLoan.Deposit = Val(txtDeposit.Text)
         TheLoan.UpFrontTotal = Val(txtUpFrontTotal.Text)
-        TheLoan.Balloon = IIf(chkBalloonPayment.CheckState = System.Windows.Forms.CheckState.Checked, True, False)
+        TheLoan.Balloon = (chkBalloonPayment.CheckState = System.Windows.Forms.CheckState.Checked)
         TheLoan.BalloonPeriod = Val(txtBalloonPeriod.Text)
         TheLoan.BalloonAmount = Val(txtBalloonPayment.Text)
-        TheLoan.InterestOnly = IIf(chkInterestOnly.CheckState = System.Windows.Forms.CheckState.Checked, True, False)
+        TheLoan.InterestOnly = (chkInterestOnly.CheckState = System.Windows.Forms.CheckState.Checked)
         TheLoan.InterestRate = Val(txtInterest.Text)
         TheLoan.InterestMethod = Loan.InterestMethodEnum.eRuleOfThumb
         TheLoan.Periods = Val(txtPeriods.Text)
@@ -82,12 +82,10 @@ Friend Class frmCalculator
     ''' </summary>
     Public Sub LoadProfile()
         Dim Installment As Installment
-        Dim Installments As Installments = New Installments
+        Dim Installments As Installments
         Dim lvwItem As System.Windows.Forms.ListViewItem
-        Dim Period As Short
 
         lsvInstallments.Items.Clear()
-        Period = 1
 
         Installments = TheLoan.BuildTotalInstallments()
         For Each Installment In Installments
@@ -145,10 +143,7 @@ Friend Class frmCalculator
 ''' <summary>
 ''' Needs a nonzero amount and term, and otherwise returns without touching the loan or the display.
 ''' </summary>
-Private Sub cmdCalc_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCalc.Click
-        Dim Fee As Fee = New Fee
-        Dim Insurance As Insurance = New Insurance
-
+Private Sub cmdCalc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCalc.Click
         If Val(txtAmount.Text) = 0 Then
             Exit Sub
         End If
@@ -169,7 +164,7 @@ Private Sub cmdCalc_Click_1(ByVal sender As System.Object, ByVal e As System.Eve
 
     End Sub
 
-    Private Sub cmdClear_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClear.Click
+    Private Sub cmdClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClear.Click
         ' Any line that fails is skipped and the rest still run, so the boxes are emptied even if
         ' the loan reset raises an error.
         On Error Resume Next
@@ -179,7 +174,6 @@ Private Sub cmdCalc_Click_1(ByVal sender As System.Object, ByVal e As System.Eve
         txtAmount.Text = ""
         txtDeposit.Text = ""
         txtUpFrontTotal.Text = ""
-        txtDeposit.Text = ""
         txtBalloonPeriod.Text = ""
         txtBalloonPayment.Text = ""
         chkBalloonPayment.CheckState = System.Windows.Forms.CheckState.Unchecked
@@ -200,14 +194,14 @@ Private Sub cmdCalc_Click_1(ByVal sender As System.Object, ByVal e As System.Eve
         txtAmount.Focus()
     End Sub
 
-    Private Sub cmdAmortization_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAmortization.Click
+    Private Sub cmdAmortization_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAmortization.Click
         ' Opens a modeless screen that shares this loan, so it shows the loan as last calculated,
         ' not edits still unsaved on this form.
         frmAmortization.Loan = TheLoan
         frmAmortization.Show()
     End Sub
 
-    Private Sub cmdInstallments_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdInstallments.Click
+    Private Sub cmdInstallments_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdInstallments.Click
         ' Copies the current entries into the loan first, so the custom installments screen starts
         ' from what is on screen.
         SetData()
@@ -215,7 +209,7 @@ Private Sub cmdCalc_Click_1(ByVal sender As System.Object, ByVal e As System.Eve
         frmCustomInstallments.Show()
     End Sub
 
-    Private Sub cmdAPR_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAPR.Click
+    Private Sub cmdAPR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAPR.Click
         Dim Apr As Single
 
         Apr = TheLoan.CalcAPR()
@@ -235,10 +229,10 @@ Private Sub cmdCalc_Click_1(ByVal sender As System.Object, ByVal e As System.Eve
         Periods = Val(InputBox("Please Enter the Number of Installments you wish to Calculate the Up Front Amount from?", "Up Front Installments"))
         txtUpFrontTotal.Text = TheLoan.CalcUpFrontTotal(Periods)
 
-        Call cmdCalc_Click_1(cmdCalc, New System.EventArgs())
+        Call cmdCalc_Click(cmdCalc, New System.EventArgs())
     End Sub
 
-    Private Sub cmdCalcBalloon_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCalcBalloon.Click
+    Private Sub cmdCalcBalloon_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCalcBalloon.Click
         ' Fills only the balloon amount box, and the loan is not recalculated until Calculate is
         ' pressed.
         txtBalloonPayment.Text = TheLoan.CalcBalloonAmount(Val(txtBalloonPeriod.Text))
