@@ -159,8 +159,6 @@ Friend Class frmFees
 		SetPaidWhen()
 	End Sub
 	Private Sub cboPaidWhen_KeyUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles cboPaidWhen.KeyUp
-		Dim KeyCode As Short = eventArgs.KeyCode
-		Dim Shift As Short = eventArgs.KeyData \ &H10000
 		SetPaidWhen()
 	End Sub
 
@@ -217,7 +215,7 @@ Friend Class frmFees
 	''' designer.
 	''' </summary>
 	Private Sub cmdTick_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdTick.Click
-		Dim Index As Short = cmdTick.GetIndex(CType(eventSender, System.Windows.Forms.Button))
+		Dim Index As Short = cmdTick.GetIndex(eventSender)
 		Select Case Index
 			Case 0
 				LoadData()
@@ -276,7 +274,6 @@ Friend Class frmFees
 	End Sub
 	Private Sub lsvItems_KeyUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles lsvItems.KeyUp
 		Dim KeyCode As Short = eventArgs.KeyCode
-		Dim Shift As Short = eventArgs.KeyData \ &H10000
 		If KeyCode = System.Windows.Forms.Keys.Down Or KeyCode = System.Windows.Forms.Keys.Up Then
 			LoadSelectedFee()
 		End If
@@ -287,8 +284,6 @@ Friend Class frmFees
 	''' column header therefore flips the order of the names.
 	''' </summary>
 	Private Sub lsvItems_ColumnClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.ColumnClickEventArgs) Handles lsvItems.ColumnClick
-		Dim colX As System.Windows.Forms.ColumnHeader
-		colX = lsvItems.Columns.Item(eventArgs.Column)
 		If lsvItems.Sorting = System.Windows.Forms.SortOrder.Ascending Then
 			lsvItems.Sorting = System.Windows.Forms.SortOrder.Descending
 		Else
@@ -318,7 +313,7 @@ Friend Class frmFees
 	''' handler that shows the list again and resets the cursor.
 	''' </summary>
 	Public Sub LoadData(Optional ByRef Loan As LoanEngineLiteNET.Loan = Nothing)
-		Dim tblX As LoanEngineLiteNET.Fee
+		Dim objFee As LoanEngineLiteNET.Fee
 
 		On Error GoTo LocalError
 		If Not Loan Is Nothing Then
@@ -332,11 +327,11 @@ Friend Class frmFees
 		lsvItems.Visible = False
 
 		SetBoundaries()
-		For Each tblX In mobjLoan.Fees
+		For Each objFee In mobjLoan.Fees
 			' Lets the window process messages between rows while a long fee list is filled.
 			System.Windows.Forms.Application.DoEvents()
-			PopulateLine(tblX)
-		Next tblX
+			PopulateLine(objFee)
+		Next objFee
 
 		' Setting Sorting sorts the rows right away, descending by name.
 		lsvItems.Sorting = System.Windows.Forms.SortOrder.Descending
@@ -427,8 +422,8 @@ LocalError:
 	Private Sub SetCommandButtons()
 		On Error Resume Next
 		With Me
-			.cmdEdit.Enabled = IIf(lsvItems.Items.Count > 0, True, False)
-			.cmdMinus.Enabled = IIf(lsvItems.Items.Count > 0, True, False)
+			.cmdEdit.Enabled = (lsvItems.Items.Count > 0)
+			.cmdMinus.Enabled = (lsvItems.Items.Count > 0)
 		End With
 	End Sub
 
@@ -471,34 +466,34 @@ LocalError:
 		On Error Resume Next
 		cboItem.Text = ""
 		cboPaidWhen.SelectedIndex = 0
-		txtFee.Text = CStr(0)
-		txtPeriods.Text = CStr(0)
-		txtSpread.Text = CStr(0)
+		txtFee.Text = "0"
+		txtPeriods.Text = "0"
+		txtSpread.Text = "0"
 		SetOptions()
 	End Sub
 
 	''' <summary>
-	''' Val reads only the leading number (for example "12.5x" gives 12.5), and CInt rounds periods
-	''' and spread. The new GUID is both the fee's ItemKey and its collection key. The list is then
-	''' rebuilt from the loan, so the new row picks up that key. Errors leave the form unchanged
-	''' without a message.
+	''' Val reads only the leading number (for example "12.5x" gives 12.5), and periods and spread
+	''' are rounded to whole numbers. The new GUID is both the fee's ItemKey and its collection key.
+	''' The list is then rebuilt from the loan, so the new row picks up that key. Errors leave the
+	''' form unchanged without a message.
 	''' </summary>
 	Public Sub AddFee()
-		Dim tblX As New LoanEngineLiteNET.Fee
+		Dim objFee As New LoanEngineLiteNET.Fee
 
 		On Error GoTo LocalError
 
-		With tblX
+		With objFee
 			' With no choice made, Paid When falls back to the first enum value.
-			If cboPaidWhen.SelectedIndex = -1 Then .PaidWhen = 0 Else .PaidWhen = CType(cboPaidWhen.SelectedIndex, LoanEngineLiteNET.Loan.PaidWhenEnum)
+			If cboPaidWhen.SelectedIndex = -1 Then .PaidWhen = LoanEngineLiteNET.Loan.PaidWhenEnum.pawFirstInstallment Else .PaidWhen = cboPaidWhen.SelectedIndex
 			.Name = Trim(cboItem.Text)
-			.Charge = CDec(Val(txtFee.Text))
-			.Period = CInt(Val(txtPeriods.Text))
-			.Spread = CInt(Val(txtSpread.Text))
+			.Charge = Val(txtFee.Text)
+			.Period = Val(txtPeriods.Text)
+			.Spread = Val(txtSpread.Text)
 			.ItemKey = GetGUID()
 		End With
 
-		mobjLoan.Fees.Add(tblX, tblX.ItemKey)
+		mobjLoan.Fees.Add(objFee, objFee.ItemKey)
 		LoadData()
 LocalError:
 
@@ -515,16 +510,12 @@ LocalError:
 
 		If lsvItems.FocusedItem Is Nothing Then Exit Sub
 
-		For	Each itm In lsvItems.Items
+		For Each itm In lsvItems.Items
 			If itm.Selected Then
-				Dim objX As Object
 				If itm.Name = "" Then
-					objX = itm.Index
-					mobjLoan.Fees.Remove(objX)
+					mobjLoan.Fees.Remove(itm.Index)
 				Else
-					objX = itm.Name
-					mobjLoan.Fees.Remove(objX)
-					itm.Name = objX
+					mobjLoan.Fees.Remove(itm.Name)
 				End If
 				lsvItems.Items.RemoveAt(itm.Index)
 			End If
@@ -539,7 +530,7 @@ LocalError:
 	''' reloaded.
 	''' </summary>
 	Public Sub EditFee()
-		Dim tblX As New LoanEngineLiteNET.Fee
+		Dim objFee As New LoanEngineLiteNET.Fee
 		Dim itmX As System.Windows.Forms.ListViewItem
 
 		On Error GoTo LocalError
@@ -549,17 +540,17 @@ LocalError:
 		End If
 		itmX = lsvItems.FocusedItem
 
-		With tblX
-			If cboPaidWhen.SelectedIndex = -1 Then .PaidWhen = 0 Else .PaidWhen = CType(cboPaidWhen.SelectedIndex, LoanEngineLiteNET.Loan.PaidWhenEnum)
+		With objFee
+			If cboPaidWhen.SelectedIndex = -1 Then .PaidWhen = LoanEngineLiteNET.Loan.PaidWhenEnum.pawFirstInstallment Else .PaidWhen = cboPaidWhen.SelectedIndex
 			.Name = Trim(cboItem.Text)
-			.Charge = CDec(Val(txtFee.Text))
-			.Period = CInt(Val(txtPeriods.Text))
-			.Spread = CInt(Val(txtSpread.Text))
+			.Charge = Val(txtFee.Text)
+			.Period = Val(txtPeriods.Text)
+			.Spread = Val(txtSpread.Text)
 			.ItemKey = itmX.Name
 		End With
 
-		mobjLoan.Fees.Amend(tblX, itmX.Name)
-		UpdateLine(tblX, itmX)
+		mobjLoan.Fees.Amend(objFee, itmX.Name)
+		UpdateLine(objFee, itmX)
 		SetOptions()
 LocalError:
 
@@ -575,7 +566,7 @@ LocalError:
 	''' Period and Spread are assigned after that, so they are the values that remain.
 	''' </summary>
 	Private Sub PopulateEdit()
-		Dim tblX As New LoanEngineLiteNET.Fee
+		Dim objFee As LoanEngineLiteNET.Fee
 
 		On Error GoTo LocalError
 
@@ -583,14 +574,14 @@ LocalError:
 			Exit Sub
 		End If
 		If lsvItems.FocusedItem.Name = "" Then
-			tblX = mobjLoan.Fees.Item(lsvItems.FocusedItem.Index)
+			objFee = mobjLoan.Fees.Item(lsvItems.FocusedItem.Index)
 		Else
-			tblX = mobjLoan.Fees.Item(lsvItems.FocusedItem.Name)
+			objFee = mobjLoan.Fees.Item(lsvItems.FocusedItem.Name)
 		End If
 
-		With tblX
+		With objFee
 			cboItem.Text = .Name
-			cboPaidWhen.SelectedIndex = CInt(.PaidWhen)
+			cboPaidWhen.SelectedIndex = .PaidWhen
 			txtFee.Text = CStr(.Charge)
 			txtPeriods.Text = CStr(.Period)
 			txtSpread.Text = CStr(.Spread)
