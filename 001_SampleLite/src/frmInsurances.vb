@@ -130,14 +130,14 @@ Friend Class frmInsurances
 				lblPeriods.Visible = True
 				lblPeriods.Text = "Periods:"
 				If txtPeriods.Text = "" Or txtPeriods.Text = "0" Then
-					txtPeriods.Text = CStr(1)
+					txtPeriods.Text = "1"
 				End If
 				If cboPaidWhen.SelectedIndex = LoanEngineLiteNET.Loan.PaidWhenEnum.pawCustomInstallment Then
 					lblSpread.Visible = True
 					lblPeriods.Text = "Start Period:"
 					txtSpread.Visible = True
 					If txtSpread.Text = "" Or txtSpread.Text = "0" Then
-						txtSpread.Text = CStr(1)
+						txtSpread.Text = "1"
 					End If
 				Else
 					lblSpread.Visible = False
@@ -172,9 +172,6 @@ Friend Class frmInsurances
 	''' Runs the same visibility update after keyboard changes to the combo.
 	''' </summary>
 	Private Sub cboPaidWhen_KeyUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles cboPaidWhen.KeyUp
-		Dim KeyCode As Short = eventArgs.KeyCode
-		Dim Shift As Short = eventArgs.KeyData \ &H10000
-
 		SetPaidWhen()
 	End Sub
 
@@ -283,14 +280,12 @@ Friend Class frmInsurances
 	End Sub
 
 	''' <summary>
-	''' 40 and 38 are the Down and Up arrow key codes. KeyUp runs after the focus has moved, so the
-	''' newly focused row is loaded.
+	''' KeyUp runs after the focus has moved, so the newly focused row is loaded.
 	''' </summary>
 	Private Sub lsvItems_KeyUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles lsvItems.KeyUp
 		Dim KeyCode As Short = eventArgs.KeyCode
-		Dim Shift As Short = eventArgs.KeyData \ &H10000
 
-		If KeyCode = 40 Or KeyCode = 38 Then
+		If KeyCode = System.Windows.Forms.Keys.Down Or KeyCode = System.Windows.Forms.Keys.Up Then
 			LoadSelectedInsurance()
 		End If
 	End Sub
@@ -300,8 +295,6 @@ Friend Class frmInsurances
 	''' item text, so rows are always ordered by the Name column.
 	''' </summary>
 	Private Sub lsvItems_ColumnClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.ColumnClickEventArgs) Handles lsvItems.ColumnClick
-		Dim ColumnHeader As System.Windows.Forms.ColumnHeader = lsvItems.Columns.Item(eventArgs.Column)
-
 		If lsvItems.Sorting = System.Windows.Forms.SortOrder.Ascending Then
 			lsvItems.Sorting = System.Windows.Forms.SortOrder.Descending
 		Else
@@ -441,8 +434,8 @@ ErrHandler:
 		With Me
 			On Error Resume Next
 
-			.cmdEdit.Enabled = IIf(lsvItems.Items.Count > 0, True, False)
-			.cmdMinus.Enabled = IIf(lsvItems.Items.Count > 0, True, False)
+			.cmdEdit.Enabled = (lsvItems.Items.Count > 0)
+			.cmdMinus.Enabled = (lsvItems.Items.Count > 0)
 
 		End With
 
@@ -483,9 +476,9 @@ ErrHandler:
 		On Error Resume Next
 		cboItem.Text = ""
 		cboPaidWhen.SelectedIndex = 0
-		txtInsurance.Text = CStr(0)
-		txtPeriods.Text = CStr(0)
-		txtSpread.Text = CStr(0)
+		txtInsurance.Text = "0"
+		txtPeriods.Text = "0"
+		txtSpread.Text = "0"
 		SetOptions()
 	End Sub
 
@@ -529,7 +522,6 @@ ErrHandler:
 	''' </summary>
 	Public Sub RemoveInsurance()
 		Dim lvsX As System.Windows.Forms.ListViewItem
-		Dim vntKey As Object
 
 		On Error Resume Next
 
@@ -540,11 +532,7 @@ ErrHandler:
 				If lvsX.Name = "" Then
 					mobjLoan.Insurances.Remove(lvsX.Index)
 				Else
-					With lvsX
-						vntKey = .Name
-						mobjLoan.Insurances.Remove(vntKey)
-						.Name = vntKey
-					End With
+					mobjLoan.Insurances.Remove(lvsX.Name)
 				End If
 				lsvItems.Items.RemoveAt(lvsX.Index)
 			End If
@@ -563,7 +551,6 @@ ErrHandler:
 
 		Dim objInsurance As LoanEngineLiteNET.Insurance
 		Dim itmX As System.Windows.Forms.ListViewItem
-		Dim vntKey As Object
 
 		On Error GoTo ErrHandler
 
@@ -584,11 +571,7 @@ ErrHandler:
 			.ItemKey = itmX.Name
 		End With
 
-		With itmX
-			vntKey = objInsurance
-			mobjLoan.Insurances.Amend(vntKey, .Name)
-			objInsurance = CType(vntKey, LoanEngineLiteNET.Insurance)
-		End With
+		mobjLoan.Insurances.Amend(objInsurance, itmX.Name)
 		UpdateLine(objInsurance, itmX)
 		SetOptions()
 
@@ -612,11 +595,10 @@ ErrHandler:
 		On Error GoTo ErrHandler
 
 		If lsvItems.FocusedItem Is Nothing Then Exit Sub
-		objInsurance = New LoanEngineLiteNET.Insurance
 		If lsvItems.FocusedItem.Name = "" Then
-			objInsurance = CType(mobjLoan.Insurances.Item(lsvItems.FocusedItem.Index), LoanEngineLiteNET.Insurance)
+			objInsurance = mobjLoan.Insurances.Item(lsvItems.FocusedItem.Index)
 		Else
-			objInsurance = CType(mobjLoan.Insurances.Item(lsvItems.FocusedItem.Name), LoanEngineLiteNET.Insurance)
+			objInsurance = mobjLoan.Insurances.Item(lsvItems.FocusedItem.Name)
 		End If
 		With objInsurance
 			cboItem.Text = .Name
