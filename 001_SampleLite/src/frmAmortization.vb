@@ -134,28 +134,28 @@ Friend Class frmAmortization
 			decBeginBalance = decBeginBalance + decTransactions - decReduction
 
 			' An exact zero shows as "0" rather than "0.00".
-			If decBeginBalance = CDec(0) Then
+			If decBeginBalance = 0 Then
 				strBalance = "0"
 			Else
-				strBalance = strPrefix & FixDecimalPlace(CDbl(decBeginBalance), CShort(2), ".")
+				strBalance = strPrefix & FixDecimalPlace(CDbl(decBeginBalance), 2, ".")
 			End If
 
-			If decInstallment = CDec(0) Then
+			If decInstallment = 0 Then
 				strInstallment = "0"
 			Else
-				strInstallment = strPrefix & FixDecimalPlace(CDbl(decInstallment), CShort(2), ".")
+				strInstallment = strPrefix & FixDecimalPlace(CDbl(decInstallment), 2, ".")
 			End If
 
-			If decInterest = CDec(0) Then
+			If decInterest = 0 Then
 				strInterest = "0"
 			Else
-				strInterest = strPrefix & FixDecimalPlace(CDbl(decInterest), CShort(2), ".")
+				strInterest = strPrefix & FixDecimalPlace(CDbl(decInterest), 2, ".")
 			End If
 
-			If decReduction = CDec(0) Then
+			If decReduction = 0 Then
 				strReduction = "0"
 			Else
-				strReduction = strPrefix & FixDecimalPlace(CDbl(decReduction), CShort(2), ".")
+				strReduction = strPrefix & FixDecimalPlace(CDbl(decReduction), 2, ".")
 			End If
 
 			' Subitem 0 already holds the period, so positions 1 to 4 fill the Balance,
@@ -195,14 +195,13 @@ Friend Class frmAmortization
 		On Error Resume Next
 		lsvItems.Columns.Clear()
 		lsvItems.Items.Clear()
-		Dim colHead As System.Windows.Forms.ColumnHeader
 
 		' Widths are given in twips and converted to pixels for the current screen.
-		colHead = lsvItems.Columns.Add("", "Period", CInt(VB6.TwipsToPixelsX(750)))
-		colHead = lsvItems.Columns.Add("", "Balance", CInt(VB6.TwipsToPixelsX(1100)))
-		colHead = lsvItems.Columns.Add("", "Installment", CInt(VB6.TwipsToPixelsX(1100)))
-		colHead = lsvItems.Columns.Add("", "Interest", CInt(VB6.TwipsToPixelsX(1100)))
-		colHead = lsvItems.Columns.Add("", "Reduction", CInt(VB6.TwipsToPixelsX(1100)))
+		lsvItems.Columns.Add("", "Period", CInt(VB6.TwipsToPixelsX(750)))
+		lsvItems.Columns.Add("", "Balance", CInt(VB6.TwipsToPixelsX(1100)))
+		lsvItems.Columns.Add("", "Installment", CInt(VB6.TwipsToPixelsX(1100)))
+		lsvItems.Columns.Add("", "Interest", CInt(VB6.TwipsToPixelsX(1100)))
+		lsvItems.Columns.Add("", "Reduction", CInt(VB6.TwipsToPixelsX(1100)))
 		' Column headers only show in Details view.
 		lsvItems.View = System.Windows.Forms.View.Details
 	End Sub
@@ -220,7 +219,7 @@ Friend Class frmAmortization
 		strDecimalSymbol = Strings.Left(strDecimalSymbol, 1)
 
 		' Zero or negative places give the mask "0", which rounds to a whole number.
-		If intDecPlace > CShort(0) Then
+		If intDecPlace > 0 Then
 			pstrDefault = "0." & New String("0"c, intDecPlace)
 		Else
 			pstrDefault = "0"
