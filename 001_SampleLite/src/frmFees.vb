@@ -32,7 +32,6 @@ Friend Class frmFees
 	''' Decides whether tick 1 calls EditFee (True) or AddFee (False).
 	''' </summary>
 	Private mblnEditing As Boolean
-	Private m_DecimalPlaces, m_DecimalSymbol As Object
 
 	Private m_NumPeriods As Long
 	Private mobjLoan As LoanEngineLiteNET.Loan = Nothing

@@ -27,8 +27,6 @@ Friend Class frmInsurances
 	''' </summary>
 	Private mblnEditing As Boolean
 
-	Private m_DecimalPlaces
-	Private m_DecimalSymbol
 	''' <summary>
 	''' Filled by SetBoundaries: the balloon period for a balloon loan, otherwise the loan's
 	''' Periods.
